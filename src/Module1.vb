@@ -48,8 +48,7 @@ Module Module1
             ' StreamWriter does not create folders, so this folder must already exist. Otherwise
             ' the exception is swallowed below and nothing is logged.
             LogPath = "C:\System.sav\logs\"
-            ' "hh" is a 12-hour clock with no AM/PM marker, so 14:05 logs as 02:05.
-            LogFormat = String.Format("[{0:yyyy/MM/dd hh:mm:ss}]Message:{1}", DateTime.Now, LogMsg.Trim())
+            LogFormat = String.Format("[{0:yyyy/MM/dd HH:mm:ss}]Message:{1}", DateTime.Now, LogMsg.Trim())
             LogPath = LogPath & LogName & ".log"
 
             'Create file stream object to write Log file text
