@@ -5,7 +5,7 @@ Imports Microsoft.VisualBasic.FileIO
 Module Module1
 
     Sub Main()
-        Dim BeatsINI As String = "C:\IXVEVO\Data\BeatsEnable.txt"
+        Dim BeatsEnableFile As String = "C:\IXVEVO\Data\BeatsEnable.txt"
         Dim HPUTargetINI As String = "C:\Program Files\MellaDor\IXVEVO Utility Center\Category.ini"
         Dim NonBeatsINI As New FileInfo("C:\Program Files\MellaDor\IXVEVO Utility Center\Beats\Category.ini")
         Dim MSSignFlag As String = "C:\SYSTEM.SAV\Flags\MSSign.flg"
@@ -18,19 +18,19 @@ Module Module1
         ' untouched.
         If FileIO.FileSystem.FileExists(MSSignFlag) = True Then
             Log_Output("MSSign.flg detected")
-            If FileIO.FileSystem.FileExists(BeatsINI) = False Then
+            If FileIO.FileSystem.FileExists(BeatsEnableFile) = False Then
                 Log_Output("NO BeatsEnable.txt detected.")
                 ' Passing True overwrites any Category.ini already in the target folder.
                 NonBeatsMSINI.CopyTo(HPUTargetINI, True)
                 Log_Output("NonBeats + MS Signature ini customized.")
-            ElseIf FileIO.FileSystem.FileExists(BeatsINI) = True Then
+            ElseIf FileIO.FileSystem.FileExists(BeatsEnableFile) = True Then
                 Log_Output("BeatsEnable.txt detected.")
                 BeatsMSINI.CopyTo(HPUTargetINI, True)
                 Log_Output("IDT Beats + MS ini Customized.")
             End If
         ElseIf FileIO.FileSystem.FileExists(MSSignFlag) = False Then
             Log_Output("NO MSSign.flag ...")
-            If FileIO.FileSystem.FileExists(BeatsINI) = True Then
+            If FileIO.FileSystem.FileExists(BeatsEnableFile) = True Then
                 Log_Output("BeatsEnable.txt detected.")
                 NonBeatsINI.CopyTo(HPUTargetINI, True)
                 Log_Output("Win + Beats ini file customized.")
