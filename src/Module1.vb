@@ -7,7 +7,7 @@ Module Module1
     Sub Main()
         Dim BeatsEnableFile As String = "C:\IXVEVO\Data\BeatsEnable.txt"
         Dim HPUTargetINI As String = "C:\Program Files\MellaDor\IXVEVO Utility Center\Category.ini"
-        Dim NonBeatsINI As New FileInfo("C:\Program Files\MellaDor\IXVEVO Utility Center\Beats\Category.ini")
+        Dim BeatsINI As New FileInfo("C:\Program Files\MellaDor\IXVEVO Utility Center\Beats\Category.ini")
         Dim MSSignFlag As String = "C:\SYSTEM.SAV\Flags\MSSign.flg"
         Dim NonBeatsMSINI As New FileInfo("C:\Program Files\MellaDor\IXVEVO Utility Center\MSSign\Category.ini")
         Dim BeatsMSINI As New FileInfo("C:\Program Files\MellaDor\IXVEVO Utility Center\MSSign\Beats\Category.ini")
@@ -32,7 +32,7 @@ Module Module1
             Log_Output("NO MSSign.flag ...")
             If FileIO.FileSystem.FileExists(BeatsEnableFile) = True Then
                 Log_Output("BeatsEnable.txt detected.")
-                NonBeatsINI.CopyTo(HPUTargetINI, True)
+                BeatsINI.CopyTo(HPUTargetINI, True)
                 Log_Output("Win + Beats ini file customized.")
             Else
                 Log_Output("ini file no need to be customized.")
